@@ -109,23 +109,26 @@ Public Class Ribbon
         Dim app = Globals.ThisAddIn.Application
 
         ' Execute starts at the beginning of the document and stops at the first match; the Find's
-        ' range moves onto that match, so Parent is the tag text that takes the color.
+        ' range moves onto that match, so Parent is the tag text that takes the color, and the next
+        ' Execute goes on after it until no match is left.
         With app.ActiveDocument.Content.Find
             .Text = "[Center]"
             .Forward = True
             .Execute()
-            If .Found = True Then
+            Do While .Found = True
                 .Parent.Font.Color = CIClr
-            End If
+                .Execute()
+            Loop
         End With
 
         With app.ActiveDocument.Content.Find
             .Text = "[Info]"
             .Forward = True
             .Execute()
-            If .Found = True Then
+            Do While .Found = True
                 .Parent.Font.Color = CIClr
-            End If
+                .Execute()
+            Loop
         End With
 
         Dim b As Integer
@@ -136,9 +139,10 @@ Public Class Ribbon
                 .Text = "[b" & b & "]"
                 .Forward = True
                 .Execute()
-                If .Found = True Then
+                Do While .Found = True
                     .Parent.Font.Color = BClr
-                End If
+                    .Execute()
+                Loop
             End With
         Next
         Dim q As Integer
@@ -147,9 +151,10 @@ Public Class Ribbon
                 .Text = "[q" & q & "]"
                 .Forward = True
                 .Execute()
-                If .Found = True Then
+                Do While .Found = True
                     .Parent.Font.Color = QClr
-                End If
+                    .Execute()
+                Loop
             End With
         Next
 
@@ -157,9 +162,10 @@ Public Class Ribbon
             .Text = "[a]"
             .Forward = True
             .Execute()
-            If .Found = True Then
+            Do While .Found = True
                 .Parent.Font.Color = AClr
-            End If
+                .Execute()
+            Loop
         End With
     End Sub
 
@@ -268,6 +274,8 @@ Public Class Ribbon
     Public Sub multiQSelectionChanged(control As Office.Core.IRibbonControl, pressed As Boolean)
         ' Inverted on purpose to match multiQgetPressed; pressed means multiQTogether is False.
         multiQTogether = Not (pressed)
+        My.Settings.multiQ = pressed
+        My.Settings.Save()
     End Sub
 
     Public Sub btnAddCenter_Click(ByVal control As Microsoft.Office.Core.IRibbonControl)
@@ -440,7 +448,7 @@ Public Class Ribbon
                         oPara = oPara.Next(1)
                         oPara.Range.Font.Color = QClr
                         isQ = False
-                    ElseIf (i < paraCount - 1) And (multiQTogether = True) And (isQ = False) And (oPara.Next.Range.Text.Trim.Length = 0) Then
+                    ElseIf (i < paraCount - 1) AndAlso (multiQTogether = True) AndAlso (isQ = False) AndAlso (oPara.Next.Range.Text.Trim.Length = 0) Then
                         isQ = True
                         oPara.Range.InsertAfter("[a]" & vbNewLine)
                         oPara = oPara.Next(1)
