@@ -67,8 +67,6 @@ Public Class Ribbon
     End Sub
     Public Sub multiQgetPressed(control As IRibbonControl, ByRef returnedVal As Object)
         returnedVal = Not (multiQTogether)
-        Me.ribbon.Invalidate()
-        Me.ribbon.InvalidateControl("multiQ")
     End Sub
 
     ''' <summary>
@@ -492,7 +490,9 @@ Public Class Ribbon
 
             ' numBlock is the next number to be issued, so this covers every block tag inserted so
             ' far plus that next number. Int() relies on the numeric check in txtB_TextChanged.
-            For b = 1 To Int(numBlock)
+            ' It counts down so that a two-digit tag such as "[b[12" is repaired whole before the
+            ' patterns for 1 could take its first digit.
+            For b = Int(numBlock) To 1 Step -1
 
                 ' Each Execute replaces every occurrence of one bracket or order mix-up with the
                 ' proper [bN]; MatchCase is off, so an upper-case B is caught too.
@@ -594,7 +594,7 @@ Public Class Ribbon
             Next
 
             ' Same set of patterns as for blocks, bounded by the next question number.
-            For q = 1 To Int(numQst)
+            For q = Int(numQst) To 1 Step -1
                 With app.ActiveDocument.Content.Find
                     .Execute(FindText:="]q" & q & "]", MatchCase:=False, _
                     MatchSoundsLike:=False, MatchAllWordForms:=False, _

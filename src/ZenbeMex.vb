@@ -495,7 +495,9 @@ Public Class ZenbeMex
 
             replaceOptArg = Word.WdReplace.wdReplaceAll
             findWrapOptArg = Word.WdFindWrap.wdFindContinue
-            For i = 1 To numBlock
+            ' Counting down repairs a two-digit marker such as "[b[12" whole before the patterns for
+            ' 1 could take its first digit.
+            For i = numBlock To 1 Step -1
                 ' Arguments are positional: find text, MatchCase False, MatchSoundsLike False,
                 ' MatchAllWordForms False, wrap, replacement, then replace-all. Case is ignored,
                 ' so "]B2]" is repaired too. Example for i = 2: "]b2]" becomes "[b2]".
@@ -520,7 +522,7 @@ Public Class ZenbeMex
                 wordApp.ActiveDocument.Content.Find.Execute("]" & i & "b[", False, Type.Missing, Type.Missing, False, False, Type.Missing, findWrapOptArg, Type.Missing, "[b" & i & "]", replaceOptArg)
                 wordApp.ActiveDocument.Content.Find.Execute("]" & i & "b]", False, Type.Missing, Type.Missing, False, False, Type.Missing, findWrapOptArg, Type.Missing, "[b" & i & "]", replaceOptArg)
             Next
-            For i = 1 To numQst
+            For i = numQst To 1 Step -1
                 wordApp.ActiveDocument.Content.Find.Execute("]q" & i & "]", False, Type.Missing, Type.Missing, False, False, Type.Missing, findWrapOptArg, Type.Missing, "[q" & i & "]", replaceOptArg)
                 wordApp.ActiveDocument.Content.Find.Execute("[q[" & i, False, Type.Missing, Type.Missing, False, False, Type.Missing, findWrapOptArg, Type.Missing, "[q" & i & "]", replaceOptArg)
                 wordApp.ActiveDocument.Content.Find.Execute("[q]" & i, False, Type.Missing, Type.Missing, False, False, Type.Missing, findWrapOptArg, Type.Missing, "[q" & i & "]", replaceOptArg)

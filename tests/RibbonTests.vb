@@ -124,6 +124,13 @@ Public Class RibbonTests
         Answer(Sub() host.Click("btnFixTags"))
         Assert.Equal("[b2]" & vbCr & "[q3]" & vbCr & "[a]" & vbCr & "[a]" & vbCr & "]b9]" & vbCr, host.Application.ActiveDocument.Content.Text)
         Assert.Equal("Done!", host.Application.StatusBar)
+
+        ' A two-digit tag is repaired whole, not as the tag for its first digit.
+        Dim twoDigits As New WordHost("[b[12" & vbLf & "[q]12")
+        twoDigits.Change("txtB", "12")
+        twoDigits.Change("txtQ", "12")
+        Answer(Sub() twoDigits.Click("btnFixTags"))
+        Assert.Equal("[b12]" & vbCr & "[q12]" & vbCr, twoDigits.Application.ActiveDocument.Content.Text)
     End Sub
 
     <Fact>
@@ -162,5 +169,26 @@ Public Class RibbonTests
             Call New WordHost("").Click("multiQ")
             Assert.Equal(pressed, New WordHost("").Value("multiQ"))
         Next
+
+        ' Office asks every control again after an invalidation: the check box's getPressed must not
+        ' invalidate, or the ribbon would refresh without end.
+        Dim ui As New CountingRibbonUI()
+        Dim ribbon As New Ribbon()
+        ribbon.Ribbon_Load(ui)
+        ribbon.multiQgetPressed(Nothing, Nothing)
+        Assert.Equal(1, ui.Invalidations)
     End Sub
+
+    Private Class CountingRibbonUI
+        Implements Microsoft.Office.Core.IRibbonUI
+        Public Invalidations As Integer
+
+        Public Sub Invalidate() Implements Microsoft.Office.Core.IRibbonUI.Invalidate
+            Invalidations += 1
+        End Sub
+
+        Public Sub InvalidateControl(ControlID As String) Implements Microsoft.Office.Core.IRibbonUI.InvalidateControl
+            Invalidations += 1
+        End Sub
+    End Class
 End Class
