@@ -280,6 +280,9 @@ Public Class Ribbon
         Dim app = Globals.ThisAddIn.Application
         ' The current color is saved first so typing after the tag goes back to it.
         Dim selR As Word.WdColor = app.Selection.Font.Color
+        ' Collapsing to the selection's end keeps selected text in its own color; the tag still
+        ' goes after it.
+        app.Selection.SetRange(app.Selection.End, app.Selection.End)
         app.Selection.Font.Color = CIClr
 
         If IsNothing(app.Selection) = False Then
@@ -297,6 +300,7 @@ Public Class Ribbon
     Public Sub btnAddInfo_Click(ByVal control As Microsoft.Office.Core.IRibbonControl)
         Dim app = Globals.ThisAddIn.Application
         Dim selR As Word.WdColor = app.Selection.Font.Color
+        app.Selection.SetRange(app.Selection.End, app.Selection.End)
         app.Selection.Font.Color = CIClr
 
         If IsNothing(app.Selection) = False Then
@@ -320,6 +324,7 @@ Public Class Ribbon
     Public Sub AddBlockTag_Click(ByVal control As Microsoft.Office.Core.IRibbonControl)
         Dim app = Globals.ThisAddIn.Application
         Dim selR As Word.WdColor = app.Selection.Font.Color
+        app.Selection.SetRange(app.Selection.End, app.Selection.End)
         app.Selection.Font.Color = BClr
 
         If IsNothing(app.Selection) = False Then
@@ -359,6 +364,7 @@ Public Class Ribbon
     Public Sub AddQ_Click(ByVal control As Microsoft.Office.Core.IRibbonControl)
         Dim app = Globals.ThisAddIn.Application
         Dim selR As Word.WdColor = app.Selection.Font.Color
+        app.Selection.SetRange(app.Selection.End, app.Selection.End)
         app.Selection.Font.Color = QClr
 
         If IsNothing(app.Selection) = False Then
@@ -392,6 +398,7 @@ Public Class Ribbon
     Public Sub AddA_Click(ByVal control As Microsoft.Office.Core.IRibbonControl)
         Dim app = Globals.ThisAddIn.Application
         Dim selR As Word.WdColor = app.Selection.Font.Color
+        app.Selection.SetRange(app.Selection.End, app.Selection.End)
 
         ' Unlike the other insert buttons, this one sets the answer color only inside each branch,
         ' after the saved color is read.
@@ -417,6 +424,7 @@ Public Class Ribbon
             ' A selection of only spaces and line breaks is treated like a caret position and gets
             ' a single answer tag.
             If app.Selection.Text.Replace(" ", "").Replace(vbCr, "").Replace(vbLf, "").Replace(vbCrLf, "") = "" Then
+                app.Selection.SetRange(app.Selection.End, app.Selection.End)
                 app.Selection.Font.Color = AClr
                 app.Selection.InsertAfter("[a]" & vbNewLine)
                 app.Selection.SetRange(app.Selection.End, app.Selection.End)
@@ -482,8 +490,7 @@ Public Class Ribbon
         Dim app = Globals.ThisAddIn.Application
         app.StatusBar = "Working.. Please Wait..."
 
-        ' Any exception ends the repair without a message, and the status bar keeps the working
-        ' text set above.
+        ' Any exception ends the repair; its message is shown and replaces the working text.
         Try
             Dim Rep As Object = Word.WdReplace.wdReplaceAll
             Dim Wrap As Object = Word.WdFindWrap.wdFindContinue
@@ -777,6 +784,8 @@ Public Class Ribbon
             MsgBox("Done!")
             app.StatusBar = "Done!"
         Catch ex As Exception
+            MsgBox(ex.Message)
+            app.StatusBar = ex.Message
         End Try
 
     End Sub

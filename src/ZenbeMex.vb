@@ -488,8 +488,7 @@ Public Class ZenbeMex
     Private Sub btnFixTags_Click(ByVal sender As System.Object, ByVal e As Microsoft.Office.Tools.Ribbon.RibbonControlEventArgs) Handles btnFixTags.Click
         Dim wordApp As Word.Application = Globals.ThisAddIn.Application
         Dim i As Integer, replaceOptArg As Object, findWrapOptArg As Object
-        ' On any exception the empty Catch shows no message, and the status bar keeps this working
-        ' text, since "Done!" is only set at the end of the Try.
+        ' On any exception the Catch shows its message, which also replaces this working text.
         wordApp.StatusBar = "Working.. Please Wait..."
         Try
 
@@ -565,6 +564,8 @@ Public Class ZenbeMex
             MsgBox("Done!")
             wordApp.StatusBar = "Done!"
         Catch ex As Exception
+            MsgBox(ex.Message)
+            wordApp.StatusBar = ex.Message
         End Try
     End Sub
 

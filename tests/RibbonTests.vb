@@ -113,7 +113,7 @@ Public Class RibbonTests
         Dim blank As New WordHost("Q" & vbLf & "  " & vbLf & "A")
         blank.Application.Selection.SetRange(2, 5)
         blank.Click("TagAll")
-        Assert.Equal({"Q wdColorAutomatic", "   wdColorGreen", "[a] wdColorGreen", "A wdColorAutomatic"}, Lines(blank))
+        Assert.Equal({"Q wdColorAutomatic", "   wdColorAutomatic", "[a] wdColorGreen", "A wdColorAutomatic"}, Lines(blank))
     End Sub
 
     <Fact>
