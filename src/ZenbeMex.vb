@@ -510,10 +510,10 @@ Public Class ZenbeMex
                 wordApp.ActiveDocument.Content.Find.Execute("[b" & i & "[", False, Type.Missing, Type.Missing, False, False, Type.Missing, findWrapOptArg, Type.Missing, "[b" & i & "]", replaceOptArg)
                 ' These four catch the number typed before the letter and brackets, e.g. "3]b["
                 ' becomes "[b3]".
-                wordApp.ActiveDocument.Content.Find.Execute("" & i & "[b[", False, Type.Missing, Type.Missing, False, False, Type.Missing, findWrapOptArg, Type.Missing, "[b" & i & "]", replaceOptArg)
-                wordApp.ActiveDocument.Content.Find.Execute("" & i & "]b[", False, Type.Missing, Type.Missing, False, False, Type.Missing, findWrapOptArg, Type.Missing, "[b" & i & "]", replaceOptArg)
-                wordApp.ActiveDocument.Content.Find.Execute("" & i & "[b]", False, Type.Missing, Type.Missing, False, False, Type.Missing, findWrapOptArg, Type.Missing, "[b" & i & "]", replaceOptArg)
-                wordApp.ActiveDocument.Content.Find.Execute("" & i & "]b]", False, Type.Missing, Type.Missing, False, False, Type.Missing, findWrapOptArg, Type.Missing, "[b" & i & "]", replaceOptArg)
+                wordApp.ActiveDocument.Content.Find.Execute(i & "[b[", False, Type.Missing, Type.Missing, False, False, Type.Missing, findWrapOptArg, Type.Missing, "[b" & i & "]", replaceOptArg)
+                wordApp.ActiveDocument.Content.Find.Execute(i & "]b[", False, Type.Missing, Type.Missing, False, False, Type.Missing, findWrapOptArg, Type.Missing, "[b" & i & "]", replaceOptArg)
+                wordApp.ActiveDocument.Content.Find.Execute(i & "[b]", False, Type.Missing, Type.Missing, False, False, Type.Missing, findWrapOptArg, Type.Missing, "[b" & i & "]", replaceOptArg)
+                wordApp.ActiveDocument.Content.Find.Execute(i & "]b]", False, Type.Missing, Type.Missing, False, False, Type.Missing, findWrapOptArg, Type.Missing, "[b" & i & "]", replaceOptArg)
                 ' These four catch the number between the opening bracket and the letter, e.g.
                 ' "[3b]" becomes "[b3]".
                 wordApp.ActiveDocument.Content.Find.Execute("[" & i & "b]", False, Type.Missing, Type.Missing, False, False, Type.Missing, findWrapOptArg, Type.Missing, "[b" & i & "]", replaceOptArg)
@@ -530,10 +530,10 @@ Public Class ZenbeMex
                 wordApp.ActiveDocument.Content.Find.Execute("]q" & i & "[", False, Type.Missing, Type.Missing, False, False, Type.Missing, findWrapOptArg, Type.Missing, "[q" & i & "]", replaceOptArg)
                 wordApp.ActiveDocument.Content.Find.Execute("[q" & i & "]", False, Type.Missing, Type.Missing, False, False, Type.Missing, findWrapOptArg, Type.Missing, "[q" & i & "]", replaceOptArg)
                 wordApp.ActiveDocument.Content.Find.Execute("[q" & i & "[", False, Type.Missing, Type.Missing, False, False, Type.Missing, findWrapOptArg, Type.Missing, "[q" & i & "]", replaceOptArg)
-                wordApp.ActiveDocument.Content.Find.Execute("" & i & "[q[", False, Type.Missing, Type.Missing, False, False, Type.Missing, findWrapOptArg, Type.Missing, "[q" & i & "]", replaceOptArg)
-                wordApp.ActiveDocument.Content.Find.Execute("" & i & "]q[", False, Type.Missing, Type.Missing, False, False, Type.Missing, findWrapOptArg, Type.Missing, "[q" & i & "]", replaceOptArg)
-                wordApp.ActiveDocument.Content.Find.Execute("" & i & "[q]", False, Type.Missing, Type.Missing, False, False, Type.Missing, findWrapOptArg, Type.Missing, "[q" & i & "]", replaceOptArg)
-                wordApp.ActiveDocument.Content.Find.Execute("" & i & "]q]", False, Type.Missing, Type.Missing, False, False, Type.Missing, findWrapOptArg, Type.Missing, "[q" & i & "]", replaceOptArg)
+                wordApp.ActiveDocument.Content.Find.Execute(i & "[q[", False, Type.Missing, Type.Missing, False, False, Type.Missing, findWrapOptArg, Type.Missing, "[q" & i & "]", replaceOptArg)
+                wordApp.ActiveDocument.Content.Find.Execute(i & "]q[", False, Type.Missing, Type.Missing, False, False, Type.Missing, findWrapOptArg, Type.Missing, "[q" & i & "]", replaceOptArg)
+                wordApp.ActiveDocument.Content.Find.Execute(i & "[q]", False, Type.Missing, Type.Missing, False, False, Type.Missing, findWrapOptArg, Type.Missing, "[q" & i & "]", replaceOptArg)
+                wordApp.ActiveDocument.Content.Find.Execute(i & "]q]", False, Type.Missing, Type.Missing, False, False, Type.Missing, findWrapOptArg, Type.Missing, "[q" & i & "]", replaceOptArg)
                 wordApp.ActiveDocument.Content.Find.Execute("[" & i & "q]", False, Type.Missing, Type.Missing, False, False, Type.Missing, findWrapOptArg, Type.Missing, "[q" & i & "]", replaceOptArg)
                 wordApp.ActiveDocument.Content.Find.Execute("[" & i & "q[", False, Type.Missing, Type.Missing, False, False, Type.Missing, findWrapOptArg, Type.Missing, "[q" & i & "]", replaceOptArg)
                 wordApp.ActiveDocument.Content.Find.Execute("]" & i & "q[", False, Type.Missing, Type.Missing, False, False, Type.Missing, findWrapOptArg, Type.Missing, "[q" & i & "]", replaceOptArg)
